@@ -42,7 +42,7 @@ Public Class Form1
         Dim OwnerWindow As Integer
 
         vbCFDIB = 8    ' we must init this value because there's an error in function declaration in clipbrd.vb file
-        If Clipboard.GetDataObject.GetDataPresent(DataFormats.Dib) Then
+        If Clipboard.GetDataObject?.GetDataPresent(DataFormats.Dib) Then
             Call OpenClipboard(OwnerWindow)
 
             DIBHandle = GetClipboardData(vbCFDIB)
