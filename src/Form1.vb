@@ -14,10 +14,8 @@ Public Class Form1
         Dim Len As Integer
         Dim Orientation As Integer
 
-        ' 33 is 2of5 Interleaved (1) plus Code39 (32); then up to 4 codes of 3 to 16 characters,
-        ' laser size 2, step 1, normal quality, orientation 3 (left to right plus right to left),
-        ' check digit verified.
-        Count = BCR_RecognizeEx(BCRSession, DIBHandle, 33, 4, 3, 16, 2, 1, 1, 3, 1)
+        ' Up to 4 codes of 3 to 16 characters, laser size 2, step 1.
+        Count = BCR_RecognizeEx(BCRSession, DIBHandle, BCR_2of5Interlaved + BCR_Code39, 4, 3, 16, 2, 1, BCR_NORMAL_QUALITY, BCR_LeftToRight + BCR_RightToLeft, BCR_CHECKDIGIT_ENABLED)
         If (Count > 0) Then
 
             For Idx = 0 To Count - 1

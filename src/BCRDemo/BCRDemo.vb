@@ -1,7 +1,6 @@
 Namespace BCRDemo
 ''' <summary>
-''' Native declarations for recobcr.dll; the constants are private, so callers outside pass their
-''' numeric values directly.
+''' Native declarations for recobcr.dll; the constants that Form1 passes are public.
 ''' </summary>
 Public Class BCRDemo
 
@@ -9,12 +8,12 @@ Public Class BCRDemo
     ' some consts from BCR
 
     ' Symbology
-    Private Const BCR_2of5Interlaved As Integer = 1
+    Public Const BCR_2of5Interlaved As Integer = 1
     Private Const BCR_2of5IATA As Integer = 2
     Private Const BCR_2of5Industrial As Integer = 4
     Private Const BCR_2of5Matrix As Integer = 8
     Private Const BCR_2of5DataLogic As Integer = 16
-    Private Const BCR_Code39 As Integer = 32
+    Public Const BCR_Code39 As Integer = 32
     Private Const BCR_PharmaCode As Integer = 64
     Private Const BCR_EAN13 As Integer = 128
     Private Const BCR_EAN8 As Integer = 256
@@ -34,8 +33,8 @@ Public Class BCRDemo
     Private Const BCR_ALL_SYMBOLS As Integer = 524287
 
     ' Orientation
-    Private Const BCR_LeftToRight As Integer = 1
-    Private Const BCR_RightToLeft As Integer = 2
+    Public Const BCR_LeftToRight As Integer = 1
+    Public Const BCR_RightToLeft As Integer = 2
     Private Const BCR_TopToBottom As Integer = 4
     Private Const BCR_BottomToTop As Integer = 8
     ''' <summary>
@@ -46,10 +45,10 @@ Public Class BCRDemo
     ''' <summary>
     ''' Quality values are exclusive choices, not bit flags.
     ''' </summary>
-    Private Const BCR_NORMAL_QUALITY As Integer = 1
+    Public Const BCR_NORMAL_QUALITY As Integer = 1
     Private Const BCR_DARK_QUALITY As Integer = 2
     Private Const BCR_LIGHT_QUALITY As Integer = 3
-    Private Const BCR_CHECKDIGIT_ENABLED As Integer = 1
+    Public Const BCR_CHECKDIGIT_ENABLED As Integer = 1
     Private Const BCR_CHECKDIGIT_DISABLED As Integer = 0
 
 
