@@ -55,9 +55,10 @@ Public Class Form1Tests
         Dim Opened = Session(Form)
         Assert.Equal("BCR Demo", Form.Text)
         Assert.Equal(2, Form.Controls.OfType(Of Button).Count())
-        Assert.Equal(2, BCR_RecognizeEx(Opened, Image, BCR_2of5Interlaved + BCR_Code39, 4, 3, 16, 2, 1, BCR_NORMAL_QUALITY, BCR_LeftToRight + BCR_RightToLeft, BCR_CHECKDIGIT_ENABLED))
+        Dim RecognizeBoth = Function() BCR_RecognizeEx(Opened, Image, BCR_2of5Interlaved + BCR_Code39, 4, 3, 16, 2, 1, BCR_NORMAL_QUALITY, BCR_LeftToRight + BCR_RightToLeft, BCR_CHECKDIGIT_ENABLED)
+        Assert.Equal(2, RecognizeBoth())
         Form.Close()
-        Assert.Equal(-1, BCR_RecognizeEx(Opened, Image, BCR_2of5Interlaved + BCR_Code39, 4, 3, 16, 2, 1, BCR_NORMAL_QUALITY, BCR_LeftToRight + BCR_RightToLeft, BCR_CHECKDIGIT_ENABLED))
+        Assert.Equal(-1, RecognizeBoth())
         BCR_FreeImage(Opened, Image)
     End Sub
 
